@@ -2,6 +2,11 @@ Imports System.Text.RegularExpressions
 
 Public Class MM
     ''' <summary>
+    ''' 喵提醒的触发地址
+    ''' </summary>
+    Public Shared Property Url As String = "https://miaotixing.com/trigger"
+
+    ''' <summary>
     ''' 发送消息到喵提醒
     ''' </summary>
     ''' <param name="code">唯一码</param>
@@ -10,7 +15,6 @@ Public Class MM
     Public Shared Function SendMsg(code As String, textMsg As String) As Boolean
         Try
             Dim fw As New FastWeb
-            Dim url As String = "https://miaotixing.com/trigger"
             '发送文本方法
             Dim dataStr As String = [String].Format("id={0}&text={1}&ts={2}&type=json", code, textMsg, getUnixTime(10))
 
