@@ -24,6 +24,7 @@ Public Class AlarmWayItem
 
     Public Function Clone() As Object Implements ICloneable.Clone
         Dim alarm As New AlarmWayItem
+        alarm.Enabled = Enabled
         alarm.Type = Type
         alarm.Data = Data
         Return alarm
