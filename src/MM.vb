@@ -16,7 +16,7 @@ Public Class MM
         Try
             Dim fw As New FastWeb
             '发送文本方法
-            Dim dataStr As String = [String].Format("id={0}&text={1}&ts={2}&type=json", code, textMsg, getUnixTime(10))
+            Dim dataStr As String = [String].Format("id={0}&text={1}&ts={2}&type=json", Net.WebUtility.UrlEncode(code), Net.WebUtility.UrlEncode(textMsg), getUnixTime(10))
 
             Dim data = fw.Post(url, dataStr, Nothing, Nothing, Nothing)
             Dim str As String = fw.BytesToString(data, True)

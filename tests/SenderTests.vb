@@ -5,7 +5,7 @@ Imports Xunit
 ''' One class, so tests that set the shared MM.Url never run at once.
 ''' </summary>
 Public Class SenderTests
-    Private Const Alarm = "监控区域出现关键词：""库存"" 已变化"
+    Private Const Alarm = "监控区域出现关键词：""库存"" 已变化 & a+b=100%"
 
     Private Shared Sub WithStub(test As Action(Of String, PushServer))
         Dim port = OneRequestServer.FreePort()
