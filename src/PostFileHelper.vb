@@ -20,12 +20,11 @@ Public Class PostFileHelper
     End Class
 
     ''' <summary>
-    ''' The literal delimiters below are "--" plus this value, and the closing one adds "--" at the
-    ''' end; all must change together.
+    ''' Each delimiter is "--" plus this value, and the closing one adds "--" at the end.
     ''' </summary>
     Private Const boundary = "----WebKitFormBoundarySTXiYx9cNNRDSO7O"
-    Private Const title1 = "Content-Disposition: form-data; name=""{0}"""
-    Private Const title2 = "Content-Disposition: form-data; name=""{0}""; filename=""{1}"""
+    Private Const textPartHeader = "Content-Disposition: form-data; name=""{0}"""
+    Private Const filePartHeader = "Content-Disposition: form-data; name=""{0}""; filename=""{1}"""
     Private buffer As List(Of data)
 
     Private fs As FileStream = Nothing
@@ -69,8 +68,7 @@ Public Class PostFileHelper
             If len = 0 Then
                 Return 0
             Else
-                Dim buff As Byte() = DataEncoding.GetBytes("------WebKitFormBoundarySTXiYx9cNNRDSO7O--" + vbCrLf)
-                Return len + buff.Length
+                Return len + DataEncoding.GetBytes("--" + boundary + "--" + vbCrLf).Length
             End If
         End Get
     End Property
@@ -81,8 +79,8 @@ Public Class PostFileHelper
     ''' </summary>
     Public Function AddTextParameter(ByVal name As String, ByVal value As String) As Byte()
         Dim sb As New StringBuilder()
-        sb.AppendLine("------WebKitFormBoundarySTXiYx9cNNRDSO7O") ' boundary
-        sb.AppendLine(String.Format(title1, name)) ' Content-Disposition: form-data; name="xxx"
+        sb.AppendLine("--" + boundary)
+        sb.AppendLine(String.Format(textPartHeader, name)) ' Content-Disposition: form-data; name="xxx"
         sb.AppendLine() ' <空行>
         sb.AppendLine(value.ToString()) ' 值
 
@@ -117,8 +115,8 @@ Public Class PostFileHelper
         If String.IsNullOrEmpty(fileContentType) Then
             fileContentType = FastWeb.Get_MIME_Type(path)
         End If
-        sb.AppendLine("------WebKitFormBoundarySTXiYx9cNNRDSO7O") ' boundary
-        sb.AppendLine(String.Format(title2, name, fileName)) ' Content-Disposition: form-data; name="xxx" filename="yyy.jpg"
+        sb.AppendLine("--" + boundary)
+        sb.AppendLine(String.Format(filePartHeader, name, fileName)) ' Content-Disposition: form-data; name="xxx" filename="yyy.jpg"
         sb.AppendLine("Content-Type:" + fileContentType)
         sb.AppendLine() ' <空行>
 
@@ -176,8 +174,7 @@ Public Class PostFileHelper
             ' The closing delimiter is added only to the last segment. Because each file entry is
             ' followed by a bytes segment, the last segment is always bytes.
             If buffer.Count = 0 Then
-                Dim buff As Byte() = DataEncoding.GetBytes("------WebKitFormBoundarySTXiYx9cNNRDSO7O--" + vbCrLf)
-                a.bytes.AddRange(buff)
+                a.bytes.AddRange(DataEncoding.GetBytes("--" + boundary + "--" + vbCrLf))
             End If
             Return a.bytes.ToArray
         End If
