@@ -60,8 +60,7 @@ Public Class PostFileHelper
                 End If
                 If d.dataType = dataType.file Then
                     ' FileInfo.Length throws if the file no longer exists.
-                    Dim f As New FileInfo(d.file)
-                    len += f.Length
+                    len += New FileInfo(d.file).Length
                 End If
             Next
 

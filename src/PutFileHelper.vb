@@ -22,8 +22,7 @@ Public Class PutFileHelper
     Private ReadOnly Property DataLength As Long Implements IUploadHelper.DataLength
         Get
             If Not String.IsNullOrEmpty(File) AndAlso My.Computer.FileSystem.FileExists(File) Then
-                Dim f As New FileInfo(File)
-                Return f.Length
+                Return New FileInfo(File).Length
             End If
             Return 0
         End Get
