@@ -16,9 +16,9 @@ Public Class MM
         Try
             Dim fw As New FastWeb
             '发送文本方法
-            Dim dataStr As String = [String].Format("id={0}&text={1}&ts={2}&type=json", Net.WebUtility.UrlEncode(code), Net.WebUtility.UrlEncode(textMsg), getUnixTime(10))
+            Dim dataStr As String = String.Format("id={0}&text={1}&ts={2}&type=json", Net.WebUtility.UrlEncode(code), Net.WebUtility.UrlEncode(textMsg), getUnixTime(10))
 
-            Dim data = fw.Post(url, dataStr, Nothing, Nothing, Nothing)
+            Dim data = fw.Post(Url, dataStr, Nothing, Nothing, Nothing)
             Dim str As String = fw.BytesToString(data, True)
             ' \x22 is a double quote. With no match, Value is "" and the result is False.
             Dim m = Regex.Match(str, "\x22code\x22\s*:\s*(?<v>\d+)")
@@ -34,12 +34,11 @@ Public Class MM
         ' time.
         Dim startTime As DateTime = TimeZone.CurrentTimeZone.ToLocalTime(New DateTime(1970, 1, 1, 0, 0, 0, 0))
         If length = 10 Then
-            ' Ticks are 100 ns, so \ 10,000,000 gives seconds (10 digits) and \ 10,000 gives
-            ' milliseconds (13 digits). Any other length gives "".
-            Return ((Now.Ticks - startTime.Ticks) \ 10000000).ToString()
+            ' Seconds give 10 digits and milliseconds 13. Any other length gives "".
+            Return ((Now.Ticks - startTime.Ticks) \ TimeSpan.TicksPerSecond).ToString()
             '转为10位时间戳
         ElseIf length = 13 Then
-            Return ((Now.Ticks - startTime.Ticks) \ 10000).ToString()
+            Return ((Now.Ticks - startTime.Ticks) \ TimeSpan.TicksPerMillisecond).ToString()
             '转为13位时间戳     
         End If
         Return ""
