@@ -4,7 +4,7 @@ Imports System.Text.RegularExpressions
 Public Class WX
     Private Class msg
         Public Property msgtype As String
-        Public Property text As New ct
+        Public Property text As New msgText
 
         Public Sub New(ByVal content As String)
             msgtype = "text"
@@ -12,7 +12,7 @@ Public Class WX
         End Sub
     End Class
 
-    Private Class ct
+    Private Class msgText
         ''' <summary>
         ''' 要发送的内容
         ''' </summary>
